@@ -1,0 +1,10 @@
+Public Class frmViewer
+
+    ''' <summary>
+    ''' Only builds the designer layout; the viewer starts with no report loaded.
+    ''' </summary>
+    Public Sub New()
+        InitializeComponent()
+    End Sub
+
+End Class
