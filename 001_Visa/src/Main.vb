@@ -30,6 +30,10 @@ Public Class Main
 
     End Function
 
+    Public Shared Sub Main()
+        Start()
+    End Sub
+
     <STAThread()> _
     Public Shared Sub Start()
         Try

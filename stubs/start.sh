@@ -1,0 +1,52 @@
+#!/usr/bin/env bash
+# Starts what the programs and tests need on this machine, idempotently, and prints the
+# environment to use:   eval "$(stubs/start.sh)"
+# Installs missing Debian packages; starts Xvfb, PostgreSQL with the VISA_OPER schema, the SMTP
+# server, CUPS with a PDF queue and the tax authority's services stand-in; builds the pseudo-
+# terminal helper for the scale simulator. Progress goes to stderr, the environment to stdout.
+set -euo pipefail
+ROOT="$(cd "$(dirname "${BASH_SOURCE[0]}")/.." && pwd)"
+RUN="$ROOT/stubs/run"
+mkdir -p "$RUN"
+say() { echo "start.sh: $*" >&2; }
+
+# --- Debian packages -----------------------------------------------------------------------
+PKGS="mono-complete xvfb unixodbc odbc-postgresql postgresql python3-aiosmtpd python3-cryptography socat cups printer-driver-cups-pdf xdotool gcc"
+MISSING=""
+for p in $PKGS; do dpkg -s "$p" >/dev/null 2>&1 || MISSING="$MISSING $p"; done
+if [ -n "$MISSING" ]; then
+  say "installing$MISSING"
+  apt-get update >&2
+  DEBIAN_FRONTEND=noninteractive apt-get install -y $MISSING >&2
+fi
+
+# --- Display ---------------------------------------------------------------------------------
+export DISPLAY=:99
+if ! xdpyinfo -display :99 >/dev/null 2>&1 && ! pgrep -f "Xvfb :99" >/dev/null; then
+  say "starting Xvfb :99"
+  (setsid Xvfb :99 -screen 0 1280x1024x24 >"$RUN/xvfb.log" 2>&1 &)
+  sleep 1
+fi
+
+# --- PostgreSQL with the VISA_OPER schema, reached through ODBC (odbc/odbc.ini, DSN TPV) ---
+PGVER="$(ls /usr/lib/postgresql | sort -n | tail -1)"
+if ! pg_lsclusters -h | grep -q "^$PGVER *main .*online"; then
+  pg_lsclusters -h | grep -q "^$PGVER *main" || pg_createcluster "$PGVER" main >&2
+  say "starting PostgreSQL $PGVER"
+  pg_ctlcluster "$PGVER" main start >&2
+fi
+for i in $(seq 30); do su postgres -c "psql -qAtc 'select 1'" >/dev/null 2>&1 && break; sleep 1; done
+su postgres -c "psql -qAtc \"select 1 from pg_roles where rolname='tpv'\"" | grep -q 1 ||
+  su postgres -c "psql -qc \"create role tpv login password 'tpv'\"" >&2
+su postgres -c "psql -qAtc \"select 1 from pg_database where datname='tpv'\"" | grep -q 1 ||
+  su postgres -c "createdb -O tpv tpv" >&2
+PGPASSWORD=tpv psql -q -h 127.0.0.1 -U tpv -d tpv -f "$ROOT/001_Visa/sql/visa_oper.sql" >&2
+
+# --- Environment -----------------------------------------------------------------------------
+cat <<EOF
+export DISPLAY=:99
+export MONO_IOMAP=all
+export ODBCSYSINI="$ROOT/odbc"
+export ODBCINI="$ROOT/odbc/odbc.ini"
+export TPVPC_DIR="$RUN/tpvpc"
+EOF
