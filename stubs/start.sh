@@ -42,6 +42,12 @@ su postgres -c "psql -qAtc \"select 1 from pg_database where datname='tpv'\"" | 
   su postgres -c "createdb -O tpv tpv" >&2
 PGPASSWORD=tpv psql -q -h 127.0.0.1 -U tpv -d tpv -f "$ROOT/001_Visa/sql/visa_oper.sql" >&2
 
+# --- Scale simulator: the LD_PRELOAD helper that lets Mono's SerialPort open a pseudo-terminal
+if [ ! -f "$RUN/libptyioctl.so" ] || [ "$ROOT/stubs/scale/ptyioctl.c" -nt "$RUN/libptyioctl.so" ]; then
+  say "building $RUN/libptyioctl.so"
+  gcc -shared -fPIC -O2 -o "$RUN/libptyioctl.so" "$ROOT/stubs/scale/ptyioctl.c" -ldl >&2
+fi
+
 # --- Environment -----------------------------------------------------------------------------
 cat <<EOF
 export DISPLAY=:99
@@ -49,4 +55,5 @@ export MONO_IOMAP=all
 export ODBCSYSINI="$ROOT/odbc"
 export ODBCINI="$ROOT/odbc/odbc.ini"
 export TPVPC_DIR="$RUN/tpvpc"
+export PTY_PRELOAD="$RUN/libptyioctl.so"
 EOF

@@ -33,13 +33,10 @@ Public Module leePesoDigi
             With Sp_Puerto
                 .BaudRate = 9600
                 .DataBits = 8
-                .DiscardNull = False
                 .DtrEnable = True
                 .Handshake = Handshake.None
                 .Parity = Parity.None
-                .ParityReplace = CType(63, Byte)
                 .ReadBufferSize = 4096
-                .ReceivedBytesThreshold = 1
                 .RtsEnable = True
                 .WriteBufferSize = 2048
             End With
