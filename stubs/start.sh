@@ -40,7 +40,18 @@ su postgres -c "psql -qAtc \"select 1 from pg_roles where rolname='tpv'\"" | gre
   su postgres -c "psql -qc \"create role tpv login password 'tpv'\"" >&2
 su postgres -c "psql -qAtc \"select 1 from pg_database where datname='tpv'\"" | grep -q 1 ||
   su postgres -c "createdb -O tpv tpv" >&2
-PGPASSWORD=tpv psql -q -h 127.0.0.1 -U tpv -d tpv -f "$ROOT/001_Visa/sql/visa_oper.sql" >&2
+PGPASSWORD=tpv PGOPTIONS="--client-min-messages=warning" psql -q -v ON_ERROR_STOP=1 -h 127.0.0.1 -U tpv -d tpv -f "$ROOT/001_Visa/sql/visa_oper.sql" >&2
+
+# --- SMTP: Debian's aiosmtpd on 127.0.0.1, ports 2525 and 25, each message into a maildir ----
+listening() { ss -Hltn "sport = :$1" | grep -q .; }
+for port in 2525 25; do
+  if ! listening "$port"; then
+    say "starting SMTP on 127.0.0.1:$port (maildir $RUN/maildir)"
+    (setsid /usr/bin/python3 -m aiosmtpd -n -l "127.0.0.1:$port" -c aiosmtpd.handlers.Mailbox "$RUN/maildir" \
+      >"$RUN/smtp-$port.log" 2>&1 &)
+  fi
+done
+for i in $(seq 30); do listening 2525 && listening 25 && break; sleep 0.5; done
 
 # --- Scale simulator: the LD_PRELOAD helper that lets Mono's SerialPort open a pseudo-terminal
 if [ ! -f "$RUN/libptyioctl.so" ] || [ "$ROOT/stubs/scale/ptyioctl.c" -nt "$RUN/libptyioctl.so" ]; then
@@ -56,4 +67,5 @@ export ODBCSYSINI="$ROOT/odbc"
 export ODBCINI="$ROOT/odbc/odbc.ini"
 export TPVPC_DIR="$RUN/tpvpc"
 export PTY_PRELOAD="$RUN/libptyioctl.so"
+export MAILDIR="$RUN/maildir"
 EOF
