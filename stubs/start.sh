@@ -53,6 +53,21 @@ for port in 2525 25; do
 done
 for i in $(seq 30); do listening 2525 && listening 25 && break; sleep 0.5; done
 
+# --- Tax authority's services stand-in: HTTPS on 127.0.0.1:722/422/701/401 for the host of
+# SaftPt's ATHost setting; certificates made once, the test CA made trusted by Mono ----------
+AT="$RUN/at"
+AT_HOST="$(grep -A1 'name="ATHost"' "$ROOT/002_SaftPt/src/App.config" | sed -n 's:.*<value>\(.*\)</value>.*:\1:p')"
+if [ ! -f "$AT/server.crt" ] || ! openssl x509 -in "$AT/server.crt" -noout -checkhost "$AT_HOST" | grep -q "does match"; then
+  say "making the stand-in's certificates for $AT_HOST in $AT"
+  /usr/bin/python3 "$ROOT/stubs/at/at_services.py" certs "$AT_HOST" "$AT"
+fi
+cert-sync --quiet --user "$AT/ca.crt" >/dev/null 2>&1 || cert-sync --user "$AT/ca.crt" >&2
+if ! listening 722; then
+  say "starting the tax authority's services stand-in"
+  (setsid /usr/bin/python3 "$ROOT/stubs/at/at_services.py" serve "$AT" "$ROOT/stubs/at/users.txt" >"$RUN/at.log" 2>&1 &)
+  for i in $(seq 30); do listening 722 && break; sleep 0.5; done
+fi
+
 # --- Scale simulator: the LD_PRELOAD helper that lets Mono's SerialPort open a pseudo-terminal
 if [ ! -f "$RUN/libptyioctl.so" ] || [ "$ROOT/stubs/scale/ptyioctl.c" -nt "$RUN/libptyioctl.so" ]; then
   say "building $RUN/libptyioctl.so"
@@ -68,4 +83,5 @@ export ODBCINI="$ROOT/odbc/odbc.ini"
 export TPVPC_DIR="$RUN/tpvpc"
 export PTY_PRELOAD="$RUN/libptyioctl.so"
 export MAILDIR="$RUN/maildir"
+export SAFTPT_DIR="$RUN/at/client"
 EOF

@@ -48,17 +48,17 @@ Public Class AT_ComunicacionSeries
         ' In test mode the CertificatePassword argument is replaced, so it is used only in
         ' production.
         If ModoTest Then
-            WSUrl = "https://servicos.portaldasfinancas.gov.pt:722/SeriesWSService"
+            WSUrl = "https://" & My.Settings.ATHost & ":722/SeriesWSService"
             Ficheiro_Certificado = CertificadoTeste
             CertificatePassword = "YOUR_TEST_CERTIFICATE_PASSWORD"
         Else
-            WSUrl = "https://servicos.portaldasfinancas.gov.pt:422/SeriesWSService"
+            WSUrl = "https://" & My.Settings.ATHost & ":422/SeriesWSService"
             Ficheiro_Certificado = CertificadoProducao
         End If
 
         ' These are relative file names, resolved against the process's current directory.
         If File.Exists(Ficheiro_Certificado) Then
-            ClientCertificate.Import(Ficheiro_Certificado, CertificatePassword, X509KeyStorageFlags.DefaultKeySet)
+            ClientCertificate = New X509Certificate2(Ficheiro_Certificado, CertificatePassword, X509KeyStorageFlags.DefaultKeySet)
         Else
             Throw New Exception(String.Format("Cannot find the certificate file {0}", Ficheiro_Certificado))
         End If
@@ -69,7 +69,7 @@ Public Class AT_ComunicacionSeries
 
         ' The same public key file is used in both test and production mode.
         If File.Exists(PublicKeyTeste) Then
-            PublicKeyCertificate.Import(PublicKeyTeste, "", X509KeyStorageFlags.DefaultKeySet)
+            PublicKeyCertificate = New X509Certificate2(PublicKeyTeste, "", X509KeyStorageFlags.DefaultKeySet)
         Else
             Throw New Exception(String.Format("Cannot find the public key file {0}", PublicKeyTeste))
         End If

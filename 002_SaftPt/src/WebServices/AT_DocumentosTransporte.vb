@@ -37,7 +37,7 @@ Public Class AT_DocumentosTransporte
         ' production.
         If ModoTest Then
             'URL WS AT Teste
-            WSUrl = "https://servicos.portaldasfinancas.gov.pt:701/sgdtws/documentosTransporte"
+            WSUrl = "https://" & My.Settings.ATHost & ":701/sgdtws/documentosTransporte"
 
             'Certificado Pessoa coletiva Teste
             Ficheiro_Certificado = CertificadoTeste
@@ -46,7 +46,7 @@ Public Class AT_DocumentosTransporte
             CertificatePassword = "YOUR_TEST_CERTIFICATE_PASSWORD"
         Else
             'URL WS AT Producao
-            WSUrl = "https://servicos.portaldasfinancas.gov.pt:401/sgdtws/documentosTransporte"
+            WSUrl = "https://" & My.Settings.ATHost & ":401/sgdtws/documentosTransporte"
 
             'Certificado Pessoa coletiva Producao  
             Ficheiro_Certificado = CertificadoProducao
@@ -55,7 +55,7 @@ Public Class AT_DocumentosTransporte
 
         ' This is a relative name, resolved against the current directory.
         If File.Exists(Ficheiro_Certificado) Then
-            ClientCertificate.Import(Ficheiro_Certificado, CertificatePassword, X509KeyStorageFlags.DefaultKeySet)
+            ClientCertificate = New X509Certificate2(Ficheiro_Certificado, CertificatePassword, X509KeyStorageFlags.DefaultKeySet)
         Else
             Throw New Exception(String.Format("Cannot find the certificate file {0}", Ficheiro_Certificado))
         End If
@@ -67,7 +67,7 @@ Public Class AT_DocumentosTransporte
 
         ' The same public key file is used in both modes.
         If File.Exists(PublicKeyTeste) Then
-            PublicKeyCertificate.Import(PublicKeyTeste, "", X509KeyStorageFlags.DefaultKeySet)
+            PublicKeyCertificate = New X509Certificate2(PublicKeyTeste, "", X509KeyStorageFlags.DefaultKeySet)
         Else
             Throw New Exception(String.Format("Cannot find the public key file {0}", PublicKeyTeste))
         End If

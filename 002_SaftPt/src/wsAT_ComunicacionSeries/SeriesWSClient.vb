@@ -81,7 +81,9 @@ Namespace wsAT_ComunicacionSeries
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
         Public Function registarSerieAsync(ByVal request As SaftPt.wsAT_ComunicacionSeries.registarSerieRequest) As System.Threading.Tasks.Task(Of SaftPt.wsAT_ComunicacionSeries.registarSerieResponse) Implements SaftPt.wsAT_ComunicacionSeries.SeriesWS.registarSerieAsync
-            Return MyBase.Channel.registarSerieAsync(request)
+            ' Mono's WCF does not pair the task-based member with registarSerie and would send and read
+            ' another message format, so the synchronous operation runs on a task.
+            Return System.Threading.Tasks.Task.Run(Function() Me.registarSerie(request))
         End Function
         
         ''' <summary>
@@ -124,7 +126,9 @@ Namespace wsAT_ComunicacionSeries
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
         Public Function finalizarSerieAsync(ByVal request As SaftPt.wsAT_ComunicacionSeries.finalizarSerieRequest) As System.Threading.Tasks.Task(Of SaftPt.wsAT_ComunicacionSeries.finalizarSerieResponse) Implements SaftPt.wsAT_ComunicacionSeries.SeriesWS.finalizarSerieAsync
-            Return MyBase.Channel.finalizarSerieAsync(request)
+            ' Mono's WCF does not pair the task-based member with finalizarSerie and would send and read
+            ' another message format, so the synchronous operation runs on a task.
+            Return System.Threading.Tasks.Task.Run(Function() Me.finalizarSerie(request))
         End Function
         
         ''' <summary>
@@ -168,7 +172,9 @@ Namespace wsAT_ComunicacionSeries
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
         Public Function consultarSeriesAsync(ByVal request As SaftPt.wsAT_ComunicacionSeries.consultarSeriesRequest) As System.Threading.Tasks.Task(Of SaftPt.wsAT_ComunicacionSeries.consultarSeriesResponse) Implements SaftPt.wsAT_ComunicacionSeries.SeriesWS.consultarSeriesAsync
-            Return MyBase.Channel.consultarSeriesAsync(request)
+            ' Mono's WCF does not pair the task-based member with consultarSeries and would send and read
+            ' another message format, so the synchronous operation runs on a task.
+            Return System.Threading.Tasks.Task.Run(Function() Me.consultarSeries(request))
         End Function
         
         ''' <summary>
@@ -211,7 +217,9 @@ Namespace wsAT_ComunicacionSeries
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
         Public Function anularSerieAsync(ByVal request As SaftPt.wsAT_ComunicacionSeries.anularSerieRequest) As System.Threading.Tasks.Task(Of SaftPt.wsAT_ComunicacionSeries.anularSerieResponse) Implements SaftPt.wsAT_ComunicacionSeries.SeriesWS.anularSerieAsync
-            Return MyBase.Channel.anularSerieAsync(request)
+            ' Mono's WCF does not pair the task-based member with anularSerie and would send and read
+            ' another message format, so the synchronous operation runs on a task.
+            Return System.Threading.Tasks.Task.Run(Function() Me.anularSerie(request))
         End Function
         
         ''' <summary>
