@@ -9,5 +9,5 @@ eval "$ENVIRONMENT"
 : > stubs/run/test.log
 dotnet build BackOffice.slnx -nologo -v q 2>&1 | tee -a stubs/run/test.log
 [ "${PIPESTATUS[0]}" -eq 0 ] || exit 1
-LD_PRELOAD="$PTY_PRELOAD" dotnet test BackOffice.slnx --no-build -nologo 2>&1 | tee -a stubs/run/test.log
+LD_PRELOAD="$PTY_PRELOAD" dotnet test BackOffice.slnx --no-build -nologo -m:1 2>&1 | tee -a stubs/run/test.log
 exit "${PIPESTATUS[0]}"

@@ -11,7 +11,7 @@ mkdir -p "$RUN"
 say() { echo "start.sh: $*" >&2; }
 
 # --- Debian packages -----------------------------------------------------------------------
-PKGS="mono-complete xvfb unixodbc odbc-postgresql postgresql python3-aiosmtpd python3-cryptography socat cups printer-driver-cups-pdf xdotool gcc"
+PKGS="mono-complete xvfb unixodbc odbc-postgresql postgresql python3-aiosmtpd python3-cryptography socat cups printer-driver-cups-pdf xdotool gcc poppler-utils"
 MISSING=""
 for p in $PKGS; do dpkg -s "$p" >/dev/null 2>&1 || MISSING="$MISSING $p"; done
 if [ -n "$MISSING" ]; then
@@ -53,6 +53,15 @@ for port in 2525 25; do
 done
 for i in $(seq 30); do listening 2525 && listening 25 && break; sleep 0.5; done
 
+# --- Printing: CUPS with the cups-pdf queue PDF; each printout lands as a PDF in ~/PDF --------
+if ! lpstat -r 2>/dev/null | grep -q "is running"; then
+  say "starting CUPS"
+  (setsid cupsd >&2 &)
+  for i in $(seq 30); do lpstat -r 2>/dev/null | grep -q "is running" && break; sleep 0.5; done
+fi
+lpstat -p PDF >/dev/null 2>&1 || lpadmin -p PDF -v cups-pdf:/ -E -P /usr/share/ppd/cups-pdf/CUPS-PDF_opt.ppd >&2
+mkdir -p "$HOME/PDF"
+
 # --- Tax authority's services stand-in: HTTPS on 127.0.0.1:722/422/701/401 for the host of
 # SaftPt's ATHost setting; certificates made once, the test CA made trusted by Mono ----------
 AT="$RUN/at"
@@ -84,4 +93,5 @@ export TPVPC_DIR="$RUN/tpvpc"
 export PTY_PRELOAD="$RUN/libptyioctl.so"
 export MAILDIR="$RUN/maildir"
 export SAFTPT_DIR="$RUN/at/client"
+export PRINTOUTS="$HOME/PDF"
 EOF

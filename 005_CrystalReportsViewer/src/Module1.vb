@@ -58,6 +58,7 @@ Module Module1
     ''' log writes nothing.
     ''' </summary>
     Public archivoDebug As String = Reflection.Assembly.GetExecutingAssembly().GetName().Name & ".debug"
+    Private bloqueoWatcher As IO.FileStream
 
     <STAThread()> _
     Public Function Main(ByVal CmdArgs() As String) As Int32
@@ -156,6 +157,14 @@ Module Module1
             Dim nuevoMutex As New Mutex(False, nombreMutex, creado)
             If creado Then
                 'se ha creado el mutex y no había previamente lo cual quiere decir que NO hay watcher en marcha (en éste o cualquier otro usuario Terminal Server)
+                ' Under Mono a named mutex does not reach other processes, so a lock on a file named
+                ' after it, held while this process runs, tells a second watcher that one is running.
+                Try
+                    bloqueoWatcher = New IO.FileStream(IO.Path.Combine(IO.Path.GetTempPath(), nombreMutex.Replace("/", "_") & ".lock"), IO.FileMode.OpenOrCreate, IO.FileAccess.ReadWrite, IO.FileShare.ReadWrite)
+                    bloqueoWatcher.Lock(0, 1)
+                Catch exBloqueo As IO.IOException
+                    Return True
+                End Try
                 Return False
             Else
                 ' Only this process's handle is closed; the mutex stays alive in the process that

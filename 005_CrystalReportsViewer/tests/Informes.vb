@@ -46,7 +46,7 @@ Friend Module Informes
                                    If f Is Nothing Then Return
                                    t.Stop()
                                    leido = lee(f)
-                                   f.Close()
+                                   If f.DialogResult = DialogResult.None Then f.Close()
                                End Sub
             t.Start()
             accion()
@@ -66,5 +66,43 @@ Friend Module Informes
         Assert.EndsWith("%%EOF" & vbLf, pdf)
         Return Text.RegularExpressions.Regex.Matches(pdf, "^\((.*)\) '$", Text.RegularExpressions.RegexOptions.Multiline).
             Cast(Of Text.RegularExpressions.Match).Select(Function(m) m.Groups(1).Value.Replace("\(", "(").Replace("\)", ")").Replace("\\", "\")).ToArray()
+    End Function
+
+    ''' <summary>Number of the last job of the CUPS queue PDF.</summary>
+    Friend Function UltimoTrabajo() As Integer
+        Dim psi As New Diagnostics.ProcessStartInfo("lpstat", "-W all -o PDF") With {.UseShellExecute = False, .RedirectStandardOutput = True}
+        Using p = Diagnostics.Process.Start(psi)
+            Return Text.RegularExpressions.Regex.Matches(p.StandardOutput.ReadToEnd(), "^PDF-([0-9]+) ", Text.RegularExpressions.RegexOptions.Multiline).
+                Cast(Of Text.RegularExpressions.Match).Select(Function(m) CInt(m.Groups(1).Value)).DefaultIfEmpty(0).Max()
+        End Using
+    End Function
+
+    ''' <summary>The copies asked for in a CUPS job: the "copies" attribute of its control file.</summary>
+    Friend Function Copias(trabajo As Integer) As Integer
+        Dim archivo = "/var/spool/cups/c" & trabajo.ToString("00000"), hasta = Now.AddSeconds(30)
+        Do Until IO.File.Exists(archivo)
+            Assert.True(Now < hasta, "no control file for CUPS job " & trabajo)
+            Threading.Thread.Sleep(250)
+        Loop
+        Dim datos = IO.File.ReadAllBytes(archivo)
+        Dim i = Text.Encoding.ASCII.GetString(datos).IndexOf(ChrW(6) & "copies" & ChrW(0) & ChrW(4)) + 9
+        Return datos(i) << 24 Or datos(i + 1) << 16 Or datos(i + 2) << 8 Or datos(i + 3)
+    End Function
+
+    ''' <summary>The text of the PDF that cups-pdf writes for a job in $PRINTOUTS.</summary>
+    Friend Function Impreso(trabajo As Integer) As String
+        Dim hasta = Now.AddSeconds(60)
+        Do
+            Dim pdf = IO.Directory.GetFiles(Environment.GetEnvironmentVariable("PRINTOUTS"), "*job_" & trabajo & ".pdf").FirstOrDefault()
+            If pdf IsNot Nothing AndAlso New IO.FileInfo(pdf).Length > 0 Then
+                Threading.Thread.Sleep(500)
+                Dim psi As New Diagnostics.ProcessStartInfo("pdftotext", """" & pdf & """ -") With {.UseShellExecute = False, .RedirectStandardOutput = True}
+                Using p = Diagnostics.Process.Start(psi)
+                    Return p.StandardOutput.ReadToEnd()
+                End Using
+            End If
+            Assert.True(Now < hasta, "no printout of CUPS job " & trabajo)
+            Threading.Thread.Sleep(250)
+        Loop
     End Function
 End Module
