@@ -11,7 +11,7 @@ mkdir -p "$RUN"
 say() { echo "start.sh: $*" >&2; }
 
 # --- Debian packages -----------------------------------------------------------------------
-PKGS="mono-complete xvfb unixodbc odbc-postgresql postgresql python3-aiosmtpd python3-cryptography socat cups printer-driver-cups-pdf xdotool gcc poppler-utils"
+PKGS="mono-complete xvfb unixodbc odbc-postgresql postgresql python3-aiosmtpd python3-cryptography cups printer-driver-cups-pdf gcc poppler-utils"
 MISSING=""
 for p in $PKGS; do dpkg -s "$p" >/dev/null 2>&1 || MISSING="$MISSING $p"; done
 if [ -n "$MISSING" ]; then
@@ -66,9 +66,11 @@ mkdir -p "$HOME/PDF"
 # SaftPt's ATHost setting; certificates made once, the test CA made trusted by Mono ----------
 AT="$RUN/at"
 AT_HOST="$(grep -A1 'name="ATHost"' "$ROOT/002_SaftPt/src/App.config" | sed -n 's:.*<value>\(.*\)</value>.*:\1:p')"
-if [ ! -f "$AT/server.crt" ] || ! openssl x509 -in "$AT/server.crt" -noout -checkhost "$AT_HOST" | grep -q "does match"; then
+if [ "$(cat "$AT/host" 2>/dev/null)" != "$AT_HOST" ]; then
   say "making the stand-in's certificates for $AT_HOST in $AT"
   /usr/bin/python3 "$ROOT/stubs/at/at_services.py" certs "$AT_HOST" "$AT"
+  echo "$AT_HOST" > "$AT/host"
+  pkill -f "at_services.py serve" || true
 fi
 cert-sync --quiet --user "$AT/ca.crt" >/dev/null 2>&1 || cert-sync --user "$AT/ca.crt" >&2
 if ! listening 722; then
