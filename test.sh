@@ -1,6 +1,7 @@
 #!/usr/bin/env bash
 # Builds every part and runs every test (as root, on a clean checkout):   ./test.sh
-# stubs/start.sh first installs and starts what the tests need; the output also goes to
+# stubs/start.sh first installs and starts what the tests need; a run longer than 20 minutes
+# fails. The output also goes to
 # stubs/run/test.log.
 set -uo pipefail
 cd "$(dirname "$0")"
@@ -9,5 +10,5 @@ eval "$ENVIRONMENT"
 : > stubs/run/test.log
 dotnet build BackOffice.slnx -nologo -v q 2>&1 | tee -a stubs/run/test.log
 [ "${PIPESTATUS[0]}" -eq 0 ] || exit 1
-LD_PRELOAD="$PTY_PRELOAD" dotnet test BackOffice.slnx --no-build -nologo -m:1 2>&1 | tee -a stubs/run/test.log
+LD_PRELOAD="$PTY_PRELOAD" timeout 1200 dotnet test BackOffice.slnx --no-build -nologo -m:1 2>&1 | tee -a stubs/run/test.log
 exit "${PIPESTATUS[0]}"

@@ -124,7 +124,7 @@ Public Class VentanasTests
     Public Sub El_vigilante_ejecuta_las_ordenes_por_antiguedad_y_Cerrar_lo_termina()
         Dim dir = Carpeta(), informes = IO.Path.Combine(dir, "con espacio")
         IO.Directory.CreateDirectory(informes)
-        Dim salida = IO.Path.Combine(dir, "salida.txt")
+        Dim salida = IO.Path.Combine(informes, "salida.txt")
         For Each nombre In {"primero", "segundo"}
             Dim rpt = Informe(informes, nombre & ".rpt", "<report title='" & nombre & "'/>")
             Dim orden = IO.Path.Combine(dir, nombre & ".txt")
@@ -133,7 +133,7 @@ Public Class VentanasTests
         Next
         Using t As New Timer With {.Interval = 200}, w As New frmWatcher(dir)
             AddHandler t.Tick, Sub()
-                                   If IO.Directory.GetFiles(dir, "*.txt").Length = 1 AndAlso IO.File.Exists(salida) Then
+                                   If IO.Directory.GetFiles(dir, "*.txt").Length = 0 AndAlso IO.File.Exists(salida) Then
                                        t.Stop()
                                        CType(w.GetType().GetProperty("CerrarToolStripMenuItem", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(w), ToolStripMenuItem).PerformClick()
                                    End If
@@ -141,7 +141,7 @@ Public Class VentanasTests
             t.Start()
             w.ShowDialog()
         End Using
-        Assert.Equal({salida}, IO.Directory.GetFiles(dir, "*.txt"))
+        Assert.Empty(IO.Directory.GetFiles(dir, "*.txt"))
         Assert.Equal({"segundo"}, IO.File.ReadAllLines(salida))
     End Sub
 

@@ -294,7 +294,9 @@ class Handler(http.server.BaseHTTPRequestHandler):
         self.send_response(status)
         self.send_header("Content-Type", "text/xml; charset=utf-8")
         self.send_header("Content-Length", str(len(payload)))
+        self.send_header("Connection", "close")
         self.end_headers()
+        self.close_connection = True
         self.wfile.write(payload)
 
     def log_message(self, fmt, *args):
@@ -302,7 +304,12 @@ class Handler(http.server.BaseHTTPRequestHandler):
 
 
 class Server(socketserver.ThreadingMixIn, http.server.HTTPServer):
+    """Each connection's TLS handshake runs in its own thread, so a slow client blocks no other."""
     daemon_threads = True
+
+    def finish_request(self, request, client_address):
+        request.settimeout(30)
+        super().finish_request(self.context.wrap_socket(request, server_side=True), client_address)
 
 
 def serve(out, users_file):
@@ -317,8 +324,7 @@ def serve(out, users_file):
     servers = []
     for port in SERIES_PORTS + DOCUMENTS_PORTS:
         s = Server(("127.0.0.1", port), Handler)
-        s.socket = ctx.wrap_socket(s.socket, server_side=True)
-        s.users, s.header_key, s.dir = users, header_key, out
+        s.context, s.users, s.header_key, s.dir = ctx, users, header_key, out
         servers.append(s)
         threading.Thread(target=s.serve_forever, daemon=True).start()
     print("serving on ports %s" % ", ".join(str(p) for p in SERIES_PORTS + DOCUMENTS_PORTS), flush=True)
