@@ -1,8 +1,7 @@
 #!/usr/bin/env bash
 # Builds every part and runs every test (as root, on a clean checkout):   ./test.sh
-# stubs/start.sh first installs and starts what the tests need; a run longer than 20 minutes
-# fails. The output also goes to
-# stubs/run/test.log.
+# stubs/start.sh first installs and starts what the tests need; a test run longer than 20
+# minutes fails. The output also goes to stubs/run/test.log.
 set -uo pipefail
 cd "$(dirname "$0")"
 ENVIRONMENT="$(stubs/start.sh)" || { echo "test.sh: stubs/start.sh failed" >&2; exit 1; }
