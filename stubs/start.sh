@@ -72,7 +72,7 @@ if [ "$(cat "$AT/host" 2>/dev/null)" != "$AT_HOST" ]; then
   echo "$AT_HOST" > "$AT/host"
   pkill -f "at_services.py serve" || true
 fi
-cert-sync --quiet --user "$AT/ca.crt" >/dev/null 2>&1 || cert-sync --user "$AT/ca.crt" >&2
+cert-sync --user "$AT/ca.crt" >/dev/null
 if ! listening 722; then
   say "starting the tax authority's services stand-in"
   (setsid /usr/bin/python3 "$ROOT/stubs/at/at_services.py" serve "$AT" "$ROOT/stubs/at/users.txt" >"$RUN/at.log" 2>&1 &)
