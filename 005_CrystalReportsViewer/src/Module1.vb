@@ -141,7 +141,8 @@ Module Module1
     End Sub
 
     ''' <summary>
-    ''' Returns True when a mutex of this name already existed, False when this call created it.
+    ''' Returns True when a mutex of this name already existed, or another process holds its lock
+    ''' file, False when this call created both.
     ''' </summary>
     Private Function watcherEnMarcha(ByVal comprobarEnGlobal As Boolean) As Boolean
         'para asegurarse de que no haya más de uno watcher ejecutándose en un entorno Terminal Server.
