@@ -44,6 +44,7 @@ PGPASSWORD=tpv PGOPTIONS="--client-min-messages=warning" psql -q -v ON_ERROR_STO
 
 # --- SMTP: Debian's aiosmtpd on 127.0.0.1, ports 2525 and 25, each message into a maildir ----
 listening() { ss -Hltn "sport = :$1" | grep -q .; }
+mkdir -p "$RUN/maildir/cur" "$RUN/maildir/new" "$RUN/maildir/tmp"
 for port in 2525 25; do
   if ! listening "$port"; then
     say "starting SMTP on 127.0.0.1:$port (maildir $RUN/maildir)"
