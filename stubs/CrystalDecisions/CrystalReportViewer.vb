@@ -44,7 +44,7 @@ Namespace CrystalDecisions.Windows.Forms
                 _parameterFieldInfo = New ParameterFields
                 Dim report = TryCast(value, ReportDocument)
                 If report IsNot Nothing Then _parameterFieldInfo.AddRange(report.ParameterFields.Select(Function(p) p.CopyForViewer()))
-                ShowReport()
+                If Visible Then ShowReport()
             End Set
         End Property
 

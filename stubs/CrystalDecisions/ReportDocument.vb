@@ -177,13 +177,7 @@ Namespace CrystalDecisions.CrystalReports.Engine
             If options.ExportDestinationType <> ExportDestinationType.DiskFile OrElse destination Is Nothing Then
                 Throw New NotSupportedException("Destino de exportación no disponible: " & options.ExportDestinationType.ToString())
             End If
-            Dim text = TryCast(options.ExportFormatOptions, TextFormatOptions)
-            If options.ExportFormatType = ExportFormatType.Text AndAlso text IsNot Nothing AndAlso text.LinesPerPage > 0 Then
-                IO.File.WriteAllText(destination.DiskFileName, String.Join(vbFormFeed, Pages(Lines(ParameterFields), text.LinesPerPage).
-                                     Select(Function(p) String.Join(vbCrLf, p) & vbCrLf)))
-            Else
-                ExportToDisk(options.ExportFormatType, destination.DiskFileName)
-            End If
+            ExportToDisk(options.ExportFormatType, destination.DiskFileName)
         End Sub
 
         Private Shared Function Pages(lines As List(Of String), perPage As Integer) As List(Of List(Of String))

@@ -177,8 +177,8 @@ Namespace CrystalDecisions.Shared
         Public Property DiskFileName As String
     End Class
 
+    ''' <summary>Taken and kept: the text export is always one page.</summary>
     Public Class TextFormatOptions
-        ''' <summary>0 writes the report as one page, without page breaks.</summary>
         Public Property LinesPerPage As Integer
         Public Property CharactersPerInch As Integer
     End Class

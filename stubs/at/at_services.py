@@ -93,8 +93,7 @@ def make_certs(host, out):
          _cert("599999993 expired client", cli_key, "AT stand-in CA", ca_key, -400, -10), ca)
     hdr_key = _key()
     hdr = _cert("AT stand-in header key", hdr_key, "AT stand-in header key", hdr_key, -1, 1825)
-    for d in ("client", "expired"):
-        _pem(os.path.join(out, d, "SaftPtPublicKey.cer"), hdr.public_bytes(serialization.Encoding.DER))
+    _pem(os.path.join(out, "client", "SaftPtPublicKey.cer"), hdr.public_bytes(serialization.Encoding.DER))
     _pem(os.path.join(out, "header.key"), hdr_key.private_bytes(serialization.Encoding.PEM, serialization.PrivateFormat.PKCS8, serialization.NoEncryption()))
 
 
