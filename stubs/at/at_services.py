@@ -79,18 +79,21 @@ def make_certs(host, out):
     for d in ("client", "expired"):
         os.makedirs(os.path.join(out, d), exist_ok=True)
     ca_key = _key()
-    ca = _cert("AT stand-in CA", ca_key, "AT stand-in CA", ca_key, -1, 3650, ca=True)
+    # a name of its own each time: Mono's cert-sync files a CA by its name's hash and drops the
+    # one it has just added when an older CA of the same name was trusted before
+    ca_name = "AT stand-in CA " + datetime.datetime.utcnow().strftime("%Y%m%d%H%M%S%f")
+    ca = _cert(ca_name, ca_key, ca_name, ca_key, -1, 3650, ca=True)
     _pem(os.path.join(out, "ca.crt"), ca.public_bytes(serialization.Encoding.PEM))
     srv_key = _key()
-    srv = _cert(host, srv_key, "AT stand-in CA", ca_key, -1, 1825,
+    srv = _cert(host, srv_key, ca_name, ca_key, -1, 1825,
                 san=[x509.DNSName(host), x509.DNSName("localhost"), x509.IPAddress(ipaddress.ip_address("127.0.0.1"))])
     _pem(os.path.join(out, "server.crt"), srv.public_bytes(serialization.Encoding.PEM))
     _pem(os.path.join(out, "server.key"), srv_key.private_bytes(serialization.Encoding.PEM, serialization.PrivateFormat.PKCS8, serialization.NoEncryption()))
     cli_key = _key()
     _pfx(os.path.join(out, "client", "SaftPtCertificateTest.pfx"), cli_key,
-         _cert("599999993 test client", cli_key, "AT stand-in CA", ca_key, -1, 1825), ca)
+         _cert("599999993 test client", cli_key, ca_name, ca_key, -1, 1825), ca)
     _pfx(os.path.join(out, "expired", "SaftPtCertificateTest.pfx"), cli_key,
-         _cert("599999993 expired client", cli_key, "AT stand-in CA", ca_key, -400, -10), ca)
+         _cert("599999993 expired client", cli_key, ca_name, ca_key, -400, -10), ca)
     hdr_key = _key()
     hdr = _cert("AT stand-in header key", hdr_key, "AT stand-in header key", hdr_key, -1, 1825)
     _pem(os.path.join(out, "client", "SaftPtPublicKey.cer"), hdr.public_bytes(serialization.Encoding.DER))
