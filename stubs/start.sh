@@ -44,6 +44,10 @@ PGPASSWORD=tpv PGOPTIONS="--client-min-messages=warning" psql -q -v ON_ERROR_STO
 
 # --- SMTP: Debian's aiosmtpd on 127.0.0.1, ports 2525 and 25, each message into a maildir ----
 listening() { ss -Hltn "sport = :$1" | grep -q .; }
+# SMTP and tax authority stand-ins started from another checkout serve that checkout's folders
+for pid in $(pgrep -f "aiosmtpd.handlers.Mailbox|at_services.py serve" || true); do
+  tr '\0' ' ' <"/proc/$pid/cmdline" 2>/dev/null | grep -qF "$ROOT/stubs/" || { kill "$pid"; sleep 1; }
+done
 mkdir -p "$RUN/maildir/cur" "$RUN/maildir/new" "$RUN/maildir/tmp"
 for port in 2525 25; do
   if ! listening "$port"; then
