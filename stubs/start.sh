@@ -24,7 +24,7 @@ fi
 export DISPLAY=:99
 if ! xdpyinfo -display :99 >/dev/null 2>&1 && ! pgrep -f "Xvfb :99" >/dev/null; then
   say "starting Xvfb :99"
-  (setsid Xvfb :99 -screen 0 1280x1024x24 >"$RUN/xvfb.log" 2>&1 &)
+  (setsid Xvfb :99 -screen 0 1280x1024x24 -noreset >"$RUN/xvfb.log" 2>&1 &)
   sleep 1
 fi
 
