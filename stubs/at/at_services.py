@@ -12,8 +12,8 @@
 
 Each request's security header is decrypted (the RSA-encrypted key in Nonce with the header key,
 then Password and Created with AES-128-ECB) and checked against USERS (lines user:password) and
-the clock; a failure is answered with a SOAP fault. Series are kept in DIR/series.json, transport
-documents in DIR/documents.json.
+the clock, and the operation is matched against the SOAPAction header; a failure is answered
+with a SOAP fault. Series are kept in DIR/series.json, transport documents in DIR/documents.json.
 """
 import base64
 import datetime
@@ -39,6 +39,7 @@ from cryptography.x509.oid import NameOID
 CERT_PASSWORD = b"YOUR_TEST_CERTIFICATE_PASSWORD"  # the password SaftPt sets in test mode
 SERIES_PORTS = (722, 422)
 DOCUMENTS_PORTS = (701, 401)
+DOCUMENTS_ACTION = "https://servicos.portaldasfinancas.gov.pt/sgdtws/documentosTransporte/"
 LOCK = threading.Lock()
 
 
@@ -277,15 +278,16 @@ class Handler(http.server.BaseHTTPRequestHandler):
             header, body = child(env, "Header"), child(env, "Body")
             user = authenticate(header, self.server.users, self.server.header_key)
             op = body[0]
+            action = self.headers.get("SOAPAction", "").strip('"')  # the operation is chosen by its action
             with LOCK:
-                if port in SERIES_PORTS and self.path == "/SeriesWSService" and local(op.tag) in ("registarSerie", "finalizarSerie", "consultarSeries", "anularSerie"):
+                if port in SERIES_PORTS and self.path == "/SeriesWSService" and local(op.tag) in ("registarSerie", "finalizarSerie", "consultarSeries", "anularSerie") and action == "http://at.gov.pt/SeriesWS/%sRequest" % local(op.tag):
                     name = local(op.tag)
                     reply = '<ns2:%sResponse xmlns:ns2="http://at.gov.pt/"><%sResp>%s</%sResp></ns2:%sResponse>' % (
                         name, name, series_operation(name, op, user, os.path.join(self.server.dir, "series.json")), name, name)
-                elif port in DOCUMENTS_PORTS and self.path == "/sgdtws/documentosTransporte" and local(op.tag) == "envioDocumentoTransporteRequestElem":
+                elif port in DOCUMENTS_PORTS and self.path == "/sgdtws/documentosTransporte" and local(op.tag) == "envioDocumentoTransporteRequestElem" and action == DOCUMENTS_ACTION:
                     reply = transport_document(op, os.path.join(self.server.dir, "documents.json"))
                 else:
-                    raise Fault("Operação desconhecida %s em %s:%d" % (local(op.tag), self.path, port))
+                    raise Fault("Operação desconhecida %s (acção %r) em %s:%d" % (local(op.tag), action, self.path, port))
             self.send(200, envelope(reply))
         except Fault as f:
             self.send(500, envelope("<soap:Fault><faultcode>soap:Client</faultcode><faultstring>%s</faultstring></soap:Fault>" % escape(str(f))))

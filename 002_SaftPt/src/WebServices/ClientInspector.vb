@@ -35,11 +35,13 @@ Public Class ClientInspector
             channel As IClientChannel) As Object _
             Implements IClientMessageInspector.BeforeSendRequest
         ' A Nothing array leaves the request untouched. An empty array, which is what the
-        ' constructor gets with no arguments, still clears every header.
+        ' constructor gets with no arguments, still clears every header but the action.
         If Me.Headers IsNot Nothing Then
-            ' Every header already on the request is removed, so only the supplied headers are
-            ' sent.
+            ' Every header already on the request is removed but the action, which the service
+            ' dispatches on, so only the action and the supplied headers are sent.
+            Dim action As String = request.Headers.Action
             request.Headers.Clear()
+            request.Headers.Action = action
 
             ' Walking backwards while always inserting at position 0 keeps the array order. For
             ' headers A and B, B is inserted first, then A, which gives A, B.
