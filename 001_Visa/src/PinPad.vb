@@ -25,9 +25,13 @@ Public Class PinPad
 		' The shared connection must be closed on entry, since Open on an open connection throws.
 		con.Open()
 		' CloseConnection together with DataTable.Load, which closes the reader when done, leaves
-		' the shared connection closed again on return.
-		dr = cmd.ExecuteReader(CommandBehavior.CloseConnection)
-		dt.Load(dr)
+		' the shared connection closed again on return; Finally closes it when either throws.
+		Try
+			dr = cmd.ExecuteReader(CommandBehavior.CloseConnection)
+			dt.Load(dr)
+		Finally
+			con.Close()
+		End Try
 
 		Return dt
 	End Function
@@ -37,10 +41,13 @@ Public Class PinPad
 
 		cmd.Connection = con
 		' Opens and closes the shared connection around each statement, so it must be closed when
-		' this is called.
+		' this is called. Finally closes it when the statement fails.
 		con.Open()
-		cmd.ExecuteNonQuery()
-		con.Close()
+		Try
+			cmd.ExecuteNonQuery()
+		Finally
+			con.Close()
+		End Try
 	End Sub
 
 	Private Sub WriteLog(ByVal operacion As String, ByVal xml As String)

@@ -72,7 +72,7 @@ Public Class TPVPC
             Case "-2" : Return "Error al cargar el XML con los datos de configuración"
             Case "-3" : Return "No se ha especificado ningún valor en el elemento datosConf/datosComercio/comercio."
             Case "-4" : Return "No se ha especificado ningún valor en el elemento datosConf/datosComercio/terminal"
-            Case "-5" : Return "No se ha especificado ningún valor en el elemento datosConf/datosComercio/terminal"
+            Case "-5" : Return "No se ha especificado ningún valor en el elemento datosConf/datosComercio/clave"
             Case "-6" : Return "No se ha especificado ningún valor en el elemento datosConf/accesoUsuario/usuario"
             Case "-7" : Return "No se ha especificado ningún valor en el elemento datosConf/accesoUsuario/clave"
             Case "-8" : Return "No se ha especificado ningún valor en el elemento datosConf/modo fnDllIniTpvpcLatente"
@@ -258,10 +258,11 @@ Public Class TPVPC
 #Region "Establecimiento conexión"
 
     ''' <summary>
-    ''' Credentials come from PaymentSettings. Each call builds a new instance and replaces any
-    ''' previous one without calling Para on it.
+    ''' Credentials come from PaymentSettings. Each call stops any previous instance with Para
+    ''' and builds a new one.
     ''' </summary>
     Public Sub Inicia(ByRef codigoError As Integer, ByRef descError As String)
+        Para()
         axImplantado = New TpvpImplantadoClass()
         codigoError = axImplantado.IniTpvpcLatente(PaymentSettings._pinpadComercio, PaymentSettings._pinpadTerminal, PaymentSettings._pinpadClave, "", "")
         descError = GetDescError(functionName.fnDllIniTpvpcLatente, codigoError)
@@ -300,13 +301,12 @@ Public Class TPVPC
         ' This refund is made against the original sale identified by pedido and rts.
         ' DevolucionSinOriginal covers refunds without it.
         codigoError = axImplantado.TrataPetComContableTrj(toImport(importe), ticket.ToString(), pedido, rts, xmlResp)
-        ' The refund reuses the PinPad error table.
-        descError = getDescError_fnDllOperPinPad(codigoError)
+        descError = GetDescError(functionName.fnDllOperComContable, codigoError)
     End Sub
 
     Public Sub DevolucionSinOriginal(ticket As Integer, ByVal importe As Double, ByRef codigoError As Integer, ByRef descError As String, ByRef xmlResp As String)
         codigoError = axImplantado.TrataPetDevSinOrigTrj(toImport(importe), ticket.ToString(), xmlResp)
-        descError = getDescError_fnDllOperPinPad(codigoError)
+        descError = GetDescError(functionName.fnDllOperComContable, codigoError)
     End Sub
 
     Public Sub ConsultaTotales(ByVal fecha As DateTime, ByVal desgloseVisaMaster As Boolean, ByVal desglosePorMarca As Boolean, ByRef codigoError As Integer, ByRef descError As String, ByRef xmlResp As String)

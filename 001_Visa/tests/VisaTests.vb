@@ -128,6 +128,20 @@ Public Class VisaTests
     End Sub
 
     <Fact>
+    Public Sub Una_escritura_fallida_no_deja_abierta_la_conexion()
+        Dim codigo = NuevaOperacion("TE", 0, 0D)
+        Dim pinpad As New PinPad(New OdbcConnection(Conexion))
+        Dim rVisa As DataRow = Nothing
+        pinpad.ReadVisaOper(codigo, "T1", "C1", rVisa)
+        rVisa.Table.Columns("CACODI").MaxLength = -1
+        rVisa("CACODI") = "C1-demasiado-largo"
+        Assert.Throws(Of Exception)(Sub() pinpad.Test(rVisa))
+        pinpad.ReadVisaOper(codigo, "T1", "C1", rVisa)
+        pinpad.Test(rVisa)
+        Assert.Equal("S", Fila(codigo)("ROK"))
+    End Sub
+
+    <Fact>
     Public Sub Devolucion_sin_original_y_comprobar_operacion_para_llamadores()
         Dim codigo = NuevaOperacion("D", 4001, 12D)
         PaymentSettings._idOper = codigo
