@@ -57,6 +57,7 @@ Module Module1
          End If
       Catch ex As Exception
          MsgBox(ex.Message)
+         Return 1
       End Try
 
 		Return 0
