@@ -151,11 +151,11 @@ Public Class Email
         message.IsBodyHtml = TPVMessage.BodyIsHtml
         message.Priority = MailPriority.Normal
 
-        For Each attachment In _attachments
-            message.Attachments.Add(New System.Net.Mail.Attachment(attachment))
-        Next
-
         Try
+            For Each attachment In _attachments
+                message.Attachments.Add(New System.Net.Mail.Attachment(attachment))
+            Next
+
             Client.Send(message)
 
         Catch ex As Exception
@@ -163,7 +163,7 @@ Public Class Email
         Finally
             ' Disposing the message also releases the attachment files it opened.
             message.Dispose()
-            Client = Nothing
+            Client.Dispose()
         End Try
 
 
