@@ -11,6 +11,7 @@ Public Class Impresion
 
     Public Function PrintReport(ByVal CmdArgs() As String) As Integer
         Dim f As frmViewer = Nothing
+        Dim db As Odbc.OdbcConnection = Nothing
         Try
             'Create a new report document
             Dim rDoc As ReportDocument
@@ -184,26 +185,37 @@ Public Class Impresion
                         If (paramCmd.firma Or rsigner.HasSignatureFile) Then
                             rsigner.ValidateSignatureFile()
                         End If
+                        ' With -container the imported report is checked the same way.
+                        If paramCmd.contenedor Then
+                            rsigner = New ReportSigner(paramCmd.informe)
+                            If (paramCmd.firma Or rsigner.HasSignatureFile) Then
+                                rsigner.ValidateSignatureFile()
+                            End If
+                        End If
                     End If
 
                     'See if the report has already been loaded once
-                    If Not reports.TryGetValue(LoadReport, rDoc) Then
+                    ' With -container the imported report is part of the key, since it changes the
+                    ' loaded document.
+                    Dim claveInforme As String = If(paramCmd.contenedor, LoadReport & "|" & paramCmd.informe, LoadReport)
+                    If Not reports.TryGetValue(claveInforme, rDoc) Then
                         'This report isn't in memory, create it
                         rDoc = New ReportDocument
-                        'Add report to memory
-                        reports.Add(LoadReport, rDoc)
-                        reportsHash.Add(LoadReport, File.GetLastWriteTime(LoadReport))
                         LoadMemoryReport(LoadReport, rDoc, paramCmd)
+                        'Add report to memory
+                        reports.Add(claveInforme, rDoc)
+                        reportsHash.Add(claveInforme, File.GetLastWriteTime(LoadReport))
                     Else
                         log("Informe ya encontrado en memoria")
                         Dim lastModif As Date = File.GetLastWriteTime(LoadReport)
-                        If reportsHash.Item(LoadReport) <> lastModif Then
+                        If reportsHash.Item(claveInforme) <> lastModif Then
                             ' informe modificado, recargar
                             rDoc = New ReportDocument
-                            LoadMemoryReport(LoadReport, rDoc, paramCmd)
                             rDoc.Load(LoadReport)
-                            reports.Item(LoadReport) = rDoc
-                            reportsHash.Item(LoadReport) = lastModif
+                            LoadMemoryReport(LoadReport, rDoc, paramCmd)
+                            reports.Item(claveInforme).Close()
+                            reports.Item(claveInforme) = rDoc
+                            reportsHash.Item(claveInforme) = lastModif
                         End If
                     End If
 
@@ -218,7 +230,7 @@ Public Class Impresion
                     rDoc.Refresh()
 
                     ' open database
-                    Dim db As New Odbc.OdbcConnection
+                    db = New Odbc.OdbcConnection
                     ' This connection is used only by the parameter form. The report's tables use
                     ' the logons set in ConnectarTaules.
                     db.ConnectionString = "DSN=" & paramCmd.odbc & ";UID=" & paramCmd.user & ";DATABASE=" & paramCmd.database & ";APP=Microsoft® Visual Studio.NET;PWD=" & paramCmd.password & ";Description=DSN creada automáticamente per BRITETIX"
@@ -234,6 +246,8 @@ Public Class Impresion
                     If paramCmd.sql <> Nothing Then
                         log("SelectionFormula = " & paramCmd.sql)
                         rDoc.RecordSelectionFormula = paramCmd.sql
+                        ' The next request reloads the report, which brings back its own formula.
+                        reportsHash.Item(claveInforme) = Date.MinValue
                     Else
                         log("SelectionFormula no informada")
                     End If
@@ -269,9 +283,10 @@ Public Class Impresion
                     Try
                         TraduceParametros(f.CrystalReportViewer1.ParameterFieldInfo)
                         TraduceFormulas(rDoc, False)
-                        AsignarFormulaImpresionPapelContinuo(rDoc, printDoc)
                     Catch ex As Exception
+                        log("Traduciendo parámetros y fórmulas.. " & ex.Message)
                     End Try
+                    AsignarFormulaImpresionPapelContinuo(rDoc, printDoc)
 
                     Dim fpr As frmParameters
                     log("New frmParameters..")
@@ -279,13 +294,16 @@ Public Class Impresion
                     log("New frmParameters.. fin")
                     Dim showForm As Boolean = True
                     ' Missing parameters open the dialog unless -dd is given. Cancelling returns 0
-                    ' without printing or exporting.
+                    ' without printing or exporting, after releasing the windows and the connection.
                     If fpr.NecessaryParameters > 0 Then
                         ' Se lanza pantalla para pedir parametros
                         log("Parametros.. se piden por pantalla")
                         If paramCmd.DefaultDemand OrElse fpr.ShowDialog() = System.Windows.Forms.DialogResult.OK Then
                             ' OK
                         Else
+                            fpr.Dispose()
+                            f.Dispose()
+                            db.Dispose()
                             Return 0
                         End If
                     Else
@@ -417,12 +435,15 @@ Public Class Impresion
 
         Catch ex As Exception
             ' ArgumentException shows only its message; other errors show the full trace. Either
-            ' way the function then returns 0, the Integer default.
+            ' way the viewer and the connection are released and the function returns -1.
             If TypeOf ex Is ArgumentException Then
                 MsgBox(ex.Message, MsgBoxStyle.Critical)
             Else
                 MsgBox(ex.ToString, MsgBoxStyle.Critical)
             End If
+            If f IsNot Nothing Then f.Dispose()
+            If db IsNot Nothing Then db.Dispose()
+            Return -1
         End Try
     End Function
 

@@ -59,6 +59,8 @@ Module Module1
     ''' </summary>
     Public archivoDebug As String = Reflection.Assembly.GetExecutingAssembly().GetName().Name & ".debug"
     Private bloqueoWatcher As IO.FileStream
+    ' Held for the life of the process, so the collector never closes the watcher's mutex.
+    Private mutexWatcher As Mutex
 
     <STAThread()> _
     Public Function Main(ByVal CmdArgs() As String) As Int32
@@ -152,16 +154,18 @@ Module Module1
         ' The executable path is part of the name, so copies run from different folders do not
         ' block each other.
         Dim nombreMutex As String = prefijoGlobalONo & "CrystalReportsViewer_" & pathEjecutable
-        nombreMutex = nombreMutex.Replace("\", "/")
+        ' The prefix keeps its backslash, which makes the name global; the path's become slashes.
+        nombreMutex = prefijoGlobalONo & nombreMutex.Substring(prefijoGlobalONo.Length).Replace("\", "/")
         Try
             Dim creado As Boolean
             Dim nuevoMutex As New Mutex(False, nombreMutex, creado)
             If creado Then
+                mutexWatcher = nuevoMutex
                 'se ha creado el mutex y no había previamente lo cual quiere decir que NO hay watcher en marcha (en éste o cualquier otro usuario Terminal Server)
                 ' Under Mono a named mutex does not reach other processes, so a lock on a file named
                 ' after it, held while this process runs, tells a second watcher that one is running.
                 Try
-                    bloqueoWatcher = New IO.FileStream(IO.Path.Combine(IO.Path.GetTempPath(), nombreMutex.Replace("/", "_") & ".lock"), IO.FileMode.OpenOrCreate, IO.FileAccess.ReadWrite, IO.FileShare.ReadWrite)
+                    bloqueoWatcher = New IO.FileStream(IO.Path.Combine(IO.Path.GetTempPath(), nombreMutex.Replace("/", "_").Replace("\", "_") & ".lock"), IO.FileMode.OpenOrCreate, IO.FileAccess.ReadWrite, IO.FileShare.ReadWrite)
                     bloqueoWatcher.Lock(0, 1)
                 Catch exBloqueo As IO.IOException
                     Return True

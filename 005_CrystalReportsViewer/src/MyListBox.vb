@@ -156,11 +156,12 @@ Public Class MyListBox
             Me.SelectedItem = vis(0).Row
         Else
             'Abrimos un form modal
-            Dim Form As New frmSearch
-            Form.DataSource = vis
-            If Form.ShowDialog(Me) = DialogResult.OK Then
-                Me.SelectedItem = Form.SelectedItem
-            End If
+            Using Form As New frmSearch
+                Form.DataSource = vis
+                If Form.ShowDialog(Me) = DialogResult.OK Then
+                    Me.SelectedItem = Form.SelectedItem
+                End If
+            End Using
         End If
         vis = Nothing
     End Sub
@@ -170,6 +171,8 @@ Public Class MyListBox
         ' Quotes are doubled so the text stays one RowFilter literal: O'Brien gives [Name] LIKE
         ' '%O''Brien%'.
         StrFilter = StrFilter.Replace("'", "''")
+        ' Brackets make [, ], * and % literal in LIKE: "50%" gives '%50[%]%'.
+        StrFilter = System.Text.RegularExpressions.Regex.Replace(StrFilter, "[\[\]*%]", "[$0]")
         If DataTable.Columns(DisplayMember).DataType Is Type.GetType("System.String") Then
             Return "[" & DisplayMember & "] LIKE '%" & StrFilter & "%'"
         Else

@@ -35,9 +35,9 @@ Public Class MyTextBox
 
             Select Case value
                 Case DataTypes.Fecha
-                    ' Limited to the length of the culture's short date pattern, e.g. dd/MM/yyyy
-                    ' allows 10 characters.
-                    Me.MaxLength = Thread.CurrentThread.CurrentCulture.DateTimeFormat.ShortDatePattern.Length
+                    ' Limited to the length of a date with two-digit day and month in the
+                    ' culture's short date pattern, e.g. dd/MM/yyyy and M/d/yyyy allow 10 characters.
+                    Me.MaxLength = New Date(2000, 12, 31).ToString(Thread.CurrentThread.CurrentCulture.DateTimeFormat.ShortDatePattern).Length
                 Case DataTypes.Hora
                     ' Five characters fit the HH:mm form written back on validation.
                     Me.MaxLength = 5
@@ -285,13 +285,13 @@ Public Class MyTextBox
             End If
         Else
             ' Digits only are split by length, e.g. 06012007 gives 06, 01, 2007; 6012007 gives 6,
-            ' 01, 2007; 120107 gives 12, 01, 07.
+            ' 01, 2007; 120107 gives 12, 01, 07; 107 gives 1, 07.
             Select Case text.Length
                 Case Is <= 2  'dd or d
                     r1 = text
                 Case Is <= 4 '0107 or 107
-                    r1 = text.Substring(0, 2)
-                    r2 = text.Substring(2)
+                    r1 = text.Substring(0, text.Length - 2)
+                    r2 = text.Substring(text.Length - 2)
                 Case Is <= 5 ' 1107
                     r1 = text.Substring(0, 1)
                     r2 = text.Substring(1, 2)

@@ -54,17 +54,17 @@ Public Class frmParameters
                                     Dim NewDiscreteValue As New ParameterDiscreteValue
                                     Select Case ParameterField.ParameterValueType
                                         Case ParameterValueKind.NumberParameter
-                                            ' CInt parses with the current culture and rounds to
-                                            ' even, so "2.5" becomes 2. Non-numeric text throws
-                                            ' InvalidCastException, and a name given as the last
-                                            ' argument makes _CmdArgs(i + 1) throw
-                                            ' IndexOutOfRangeException.
-                                            NewDiscreteValue.Value = CInt(_CmdArgs(i + 1))
+                                            ' CDbl parses with the current culture, so "2.5" stays
+                                            ' 2.5. Non-numeric text throws InvalidCastException,
+                                            ' and a name given as the last argument makes
+                                            ' _CmdArgs(i + 1) throw IndexOutOfRangeException.
+                                            NewDiscreteValue.Value = CDbl(_CmdArgs(i + 1))
                                         Case ParameterValueKind.CurrencyParameter
                                             NewDiscreteValue.Value = CDbl(_CmdArgs(i + 1))
+                                        Case ParameterValueKind.DateParameter, ParameterValueKind.DateTimeParameter
+                                            NewDiscreteValue.Value = CDate(_CmdArgs(i + 1))
                                         Case Else
-                                            ' Dates and strings are passed on as the raw argument
-                                            ' text.
+                                            ' Strings are passed on as the raw argument text.
                                             NewDiscreteValue.Value = _CmdArgs(i + 1)
                                     End Select
                                     ParameterField.CurrentValues.Add(NewDiscreteValue)
@@ -73,17 +73,21 @@ Public Class frmParameters
                                     Dim NewRangeValue As New ParameterRangeValue
                                     Select Case ParameterField.ParameterValueType
                                         Case ParameterValueKind.NumberParameter
-                                            NewRangeValue.StartValue = CInt(_CmdArgs(i + 1))
+                                            NewRangeValue.StartValue = CDbl(_CmdArgs(i + 1))
                                         Case ParameterValueKind.CurrencyParameter
                                             NewRangeValue.StartValue = CDbl(_CmdArgs(i + 1))
+                                        Case ParameterValueKind.DateParameter, ParameterValueKind.DateTimeParameter
+                                            NewRangeValue.StartValue = CDate(_CmdArgs(i + 1))
                                         Case Else
                                             NewRangeValue.StartValue = _CmdArgs(i + 1)
                                     End Select
                                     Select Case ParameterField.ParameterValueType
                                         Case ParameterValueKind.NumberParameter
-                                            NewRangeValue.EndValue = CInt(_CmdArgs(i + 2))
+                                            NewRangeValue.EndValue = CDbl(_CmdArgs(i + 2))
                                         Case ParameterValueKind.CurrencyParameter
                                             NewRangeValue.EndValue = CDbl(_CmdArgs(i + 2))
+                                        Case ParameterValueKind.DateParameter, ParameterValueKind.DateTimeParameter
+                                            NewRangeValue.EndValue = CDate(_CmdArgs(i + 2))
                                         Case Else
                                             NewRangeValue.EndValue = _CmdArgs(i + 2)
                                     End Select
@@ -513,8 +517,9 @@ Public Class frmParameters
                 Case DiscreteOrRangeKind.DiscreteValue
                     ' Under late binding, False, 0 and an empty string all compare equal to
                     ' Nothing, so such values add nothing here. The dato1_Selected flag is what
-                    ' keeps an unchecked box (False) from being dropped.
-                    If dato1 <> Nothing Or dato1_Selected Then
+                    ' keeps an unchecked box (False) from being dropped, and a number box with a
+                    ' value gives a Double, so 0 is kept too.
+                    If dato1 <> Nothing Or TypeOf dato1 Is Double Or dato1_Selected Then
                         Dim newValue As New ParameterDiscreteValue()
                         newValue.Value = dato1
                         parameterfield.CurrentValues.Add(newValue)
@@ -523,8 +528,8 @@ Public Class frmParameters
                     Dim newValue As New ParameterRangeValue
                     ' An empty start is replaced by a low bound so the range stays open-ended:
                     ' 1800-01-01 for dates, Int32.MinValue for numbers, "-" for strings. Other
-                    ' kinds leave StartValue unset.
-                    If dato1 = Nothing Then
+                    ' kinds leave StartValue unset. A number of 0 is a Double, so it is kept.
+                    If dato1 = Nothing And TypeOf dato1 IsNot Double Then
                         Select Case parameterfield.ParameterValueKind
                             Case ParameterValueKind.DateParameter, ParameterValueKind.DateTimeParameter
                                 newValue.StartValue = New Date(1800, 1, 1)
@@ -539,8 +544,8 @@ Public Class frmParameters
 
                     ' An empty end gets a high bound (9000-12-31, Int32.MaxValue, or a run of
                     ' "z"). A check box never counts as empty, because dato2_Selected is set for
-                    ' it.
-                    If dato2 = Nothing And Not dato2_Selected Then
+                    ' it, nor does a number of 0.
+                    If dato2 = Nothing And Not dato2_Selected And TypeOf dato2 IsNot Double Then
                         Select Case parameterfield.ParameterValueKind
                             Case ParameterValueKind.DateParameter, ParameterValueKind.DateTimeParameter
                                 newValue.EndValue = New Date(9000, 12, 31)

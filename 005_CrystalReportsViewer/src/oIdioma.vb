@@ -18,7 +18,8 @@ Public Class oIdioma
                     Dim sLine As String
                     Do
                         sLine = objReader.ReadLine()
-                        If Not sLine Is Nothing AndAlso sLine <> "" Then
+                        ' A line without "=", such as a comment, is skipped.
+                        If Not sLine Is Nothing AndAlso sLine.Contains("=") Then
                             Dim codigo As String = sLine.Split("=")(0)
                             Dim texto As String = sLine.Split("=")(1)
                             If idioma.ContainsKey(codigo) Then
@@ -42,7 +43,7 @@ Public Class oIdioma
                     Dim sLine As String
                     Do
                         sLine = objReader.ReadLine()
-                        If Not sLine Is Nothing AndAlso sLine <> "" Then
+                        If Not sLine Is Nothing AndAlso sLine.Contains("=") Then
                             Dim codigo As String = sLine.Split("=")(0)
                             Dim texto As String = sLine.Split("=")(1)
                             If idioma.ContainsKey(codigo) Then

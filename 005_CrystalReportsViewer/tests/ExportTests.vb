@@ -28,7 +28,7 @@ Public Class ExportTests
         Dim l = LineasPdf(pdf)
         Assert.Equal("Ventas", l(0))
         Assert.Contains("Parámetro Tienda (12|Tienda): T1", l)
-        Assert.Contains("Parámetro Cantidad: 2", l)
+        Assert.Contains("Parámetro Cantidad: 2.5", l)
         Assert.Contains("Parámetro Importe: 12.5", l)
         Assert.Contains("Parámetro Fechas: 2024-01-01 .. 2024-01-31", l)
     End Sub
@@ -40,6 +40,14 @@ Public Class ExportTests
         Assert.Equal({"Ventas", "Listado", "Parámetro Tienda (12|Tienda): T1"}, l.Take(3))
         Assert.Contains("Parámetro Fechas: 2024-01-01 .. 2024-01-31", l)
         Assert.Contains("Selección: {DOCUMENTS.TIPDOC} = 'F'", l)
+
+        ' In one process the report stays cached; a later run without -sql is not filtered.
+        Dim rpt = Informe(dir, "cache.rpt", Ventas), txt = IO.Path.Combine(dir, "cache.txt")
+        Dim args = {rpt}.Concat(Dsn).Concat(Valores).Concat({"-txt", txt})
+        Assert.Equal(0, New Impresion().PrintReport(args.Concat({"-sql", "{DOCUMENTS.TIPDOC} = 'F'"}).ToArray()))
+        Assert.Contains("Selección: {DOCUMENTS.TIPDOC} = 'F'", IO.File.ReadAllLines(txt))
+        Assert.Equal(0, New Impresion().PrintReport(args.ToArray()))
+        Assert.DoesNotContain("Selección: {DOCUMENTS.TIPDOC} = 'F'", IO.File.ReadAllLines(txt))
     End Sub
 
     <Fact>
@@ -89,6 +97,12 @@ Public Class ExportTests
         msg = Mensaje(Sub() Call New Impresion().PrintReport({sinFirma}.Concat(Dsn).Concat({"-sign", "-txt", txt}).ToArray()))
         Assert.StartsWith("No se puede imprimir porque este informe requiere estar firmado digitalmente", msg)
         Assert.False(IO.File.Exists(txt))
+
+        Dim contenedor = Informe(dir, "contenedor.rpt", "<report title='Contenedor'><section name='Detalle'/></report>")
+        Call New ReportSigner(contenedor).SignReportFile()
+        msg = Mensaje(Sub() Call New Impresion().PrintReport({sinFirma}.Concat(Dsn).Concat({"-container", contenedor, "-sign", "-txt", txt}).ToArray()))
+        Assert.Equal("No se puede imprimir porque este informe requiere estar firmado digitalmente y no se ha encontrado su firma " & sinFirma, msg)
+        Assert.False(IO.File.Exists(txt))
     End Sub
 
     <Fact>
@@ -101,6 +115,15 @@ Public Class ExportTests
                       "    Vínculo {DOCUMENTS.BOCODI} -> {?Tienda} ({?Tienda})", "    Vínculo {DOCUMENTS.CACODI} -> {?Caja} ({?Caja})",
                       "    Vínculo {DOCUMENTS.TIPDOC} -> {?Tipdoc} ({?Tipdoc})", "    Vínculo {DOCUMENTS.TICODI} -> {?Codigo} ({?Codigo})",
                       "    Vínculo {?esCopia} -> {?esCopia} ({?esCopia})", "    Vínculo {?numCopia} -> {?numCopia} ({?numCopia})"}, l)
+
+        ' In one process: another report in the same container, then the same after the container changed.
+        Dim txt = IO.Path.Combine(dir, "contenedor.txt")
+        For Each nombre In {"Uno", "Dos", "Dos cambiado"}
+            If nombre = "Dos cambiado" Then IO.File.SetLastWriteTime(contenedor, Now.AddMinutes(1))
+            Dim rpt = Informe(dir, nombre.Split(" "c)(0) & ".rpt", "<report title='" & nombre & "'/>")
+            Assert.Equal(0, New Impresion().PrintReport({rpt}.Concat(Dsn).Concat({"-container", contenedor, "-txt", txt}).ToArray()))
+            Assert.Equal({"Contenedor", "Subinforme SubReport en Detalle:", "    " & nombre}, IO.File.ReadAllLines(txt).Take(3))
+        Next
     End Sub
 
     <Fact>

@@ -18,9 +18,24 @@ Public Class VentanasTests
         Dim p = Campos(ExportTests.Ventas)
         Using f As New frmParameters(p, Nothing, "Cantidad 2.5 Importe 12.5 Fechas 2024-01-01 2024-01-31 ".Split(" "c))
             Assert.Equal(1, f.NecessaryParameters)
-            Assert.Equal(Of Object)(2, CType(p("Cantidad").CurrentValues(0), ParameterDiscreteValue).Value)
+            Assert.Equal(Of Object)(2.5, CType(p("Cantidad").CurrentValues(0), ParameterDiscreteValue).Value)
             Assert.Equal(Of Object)(12.5, CType(p("Importe").CurrentValues(0), ParameterDiscreteValue).Value)
-            Assert.Equal(Of Object)("2024-01-31", CType(p("Fechas").CurrentValues(0), ParameterRangeValue).EndValue)
+            Assert.Equal(Of Object)(New Date(2024, 1, 31), CType(p("Fechas").CurrentValues(0), ParameterRangeValue).EndValue)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Un_cero_tecleado_es_un_valor_de_numero_y_de_rango()
+        Dim p = Campos("<report><parameter name='Cantidad' kind='Number'/><parameter name='Numero' kind='Number' range='true'/></report>")
+        Using f As New frmParameters(p, Nothing, Nothing)
+            f.Show()
+            For Each caja In f.Controls.OfType(Of MyTextBox)()
+                caja.Text = "0"
+            Next
+            CType(f.Controls("btnOk"), Button).PerformClick()
+            Assert.Equal(Of Object)(0.0, CType(p("Cantidad").CurrentValues(0), ParameterDiscreteValue).Value)
+            Dim rango = CType(p("Numero").CurrentValues(0), ParameterRangeValue)
+            Assert.Equal(Of Object)({0.0, 0.0}, {rango.StartValue, rango.EndValue})
         End Using
     End Sub
 
@@ -87,7 +102,7 @@ Public Class VentanasTests
                                                        Sub() Assert.Equal(0, New Impresion().PrintReport({rpt}.Concat(Dsn).Concat(ExportTests.Valores).Concat(args).ToArray())))
         Dim texto = vista({"-w"})
         Assert.StartsWith("Ventas" & vbCrLf & "Listado" & vbCrLf, texto)
-        Assert.Contains(vbCrLf & "Parámetro Cantidad: 2" & vbCrLf, texto)
+        Assert.Contains(vbCrLf & "Parámetro Cantidad: 2.5" & vbCrLf, texto)
         Assert.Null(vista({"-w", "-hidden"}))
     End Sub
 
@@ -183,6 +198,7 @@ Public Class VentanasTests
                          End Function
             Assert.Equal(Today.AddDays(7).ToString("dd/MM/yyyy"), valida(fecha, "+7"))
             Assert.Equal(New Date(Today.Year, 7, 11).ToString("dd/MM/yyyy"), valida(fecha, "1107"))
+            Assert.Equal(New Date(Today.Year, 7, 1).ToString("dd/MM/yyyy"), valida(fecha, "107"))
             Assert.Equal("06/01/2007", valida(fecha, "6/1/2007"))
             Assert.Equal(New Date(2007, 1, 6), fecha.Value)
             Assert.Equal("2,13", valida(numero, "2,125"))
@@ -193,6 +209,13 @@ Public Class VentanasTests
             Assert.Equal("La fecha no es correcta", Cierra("frmDialog", Function(d) d.Controls("lblMensaje").Text, Sub() valido = f.ValidateChildren()))
             Assert.False(valido)
             Assert.Equal("31/02/2024", fecha.Text)
+
+            ' A pattern with single-letter day and month still takes a full date.
+            fecha.Clear()
+            Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-US")
+            Dim usa As New MyTextBox With {.DataType = MyTextBox.DataTypes.Fecha}
+            f.Controls.Add(usa)
+            Assert.Equal("12/25/2024", valida(usa, "12/25/2024"))
         End Using
         Finally
             Threading.Thread.CurrentThread.CurrentCulture = cultura
@@ -204,7 +227,7 @@ Public Class VentanasTests
         Using f As New Form, lista As New MyListBox
             f.Controls.Add(lista)
             f.Show()
-            lista.InsertRow("1", "Primero") : lista.InsertRow("2", "Segundo") : lista.InsertRow("3", "Tercero")
+            lista.InsertRow("1", "Primero") : lista.InsertRow("2", "Segundo") : lista.InsertRow("3", "Tercero") : lista.InsertRow("4", "Caja [A]")
             Dim texto = lista.Controls("TextBox1")
             texto.Text = "gund"
             f.ValidateChildren()
@@ -221,6 +244,11 @@ Public Class VentanasTests
                                 End Function, Sub() f.ValidateChildren())
             Assert.Equal("3", lista.SelectedValue)
             Assert.Equal("Tercero", texto.Text)
+
+            lista.SelectedItem = Nothing
+            texto.Text = "[A"
+            f.ValidateChildren()
+            Assert.Equal("4", lista.SelectedValue)
         End Using
     End Sub
 

@@ -119,6 +119,10 @@ Namespace CrystalDecisions.CrystalReports.Engine
         Public Sub Refresh()
         End Sub
 
+        ''' <summary>The report holds no open file or temporary copy, so there is nothing to release.</summary>
+        Public Sub Close()
+        End Sub
+
         Private Shared Function FormatValue(value As Object) As String
             If TypeOf value Is Date Then
                 Dim d = CDate(value)
