@@ -401,8 +401,12 @@ Public Class Impresion
                                     rDoc.PrintToPrinter(paramCmd.ncopies, False, 0, 0)
                                 End If
                             Catch ex As Exception
-                                ' Print errors are shown and the function still returns 0.
+                                ' Print errors are shown, and the function returns -1 after
+                                ' releasing the viewer and the connection.
                                 MsgBox(ex.ToString)
+                                f.Dispose()
+                                db.Dispose()
+                                Return -1
                             End Try
                         End If
                     End If
