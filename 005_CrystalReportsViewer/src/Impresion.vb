@@ -211,7 +211,6 @@ Public Class Impresion
                         If reportsHash.Item(claveInforme) <> lastModif Then
                             ' informe modificado, recargar
                             rDoc = New ReportDocument
-                            rDoc.Load(LoadReport)
                             LoadMemoryReport(LoadReport, rDoc, paramCmd)
                             reports.Item(claveInforme).Close()
                             reports.Item(claveInforme) = rDoc
