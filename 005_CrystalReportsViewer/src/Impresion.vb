@@ -41,47 +41,47 @@ Public Class Impresion
                         ' caught below; the values parsed before it are kept.
                         For i = 1 To CmdArgs.GetUpperBound(0)
                             Select Case CmdArgs(i)
-                                Case "-s"
+                                Case argSERVER
                                     paramCmd.server = CmdArgs(i + 1)
                                     i = i + 1
-                                Case "-o"
+                                Case argODBC
                                     paramCmd.odbc = CmdArgs(i + 1)
                                     i = i + 1
-                                Case "-d"
+                                Case argDATABASE
                                     paramCmd.database = CmdArgs(i + 1)
                                     i = i + 1
-                                Case "-u"
+                                Case argUSER
                                     paramCmd.user = CmdArgs(i + 1)
                                     i = i + 1
-                                Case "-c"
+                                Case argPASSWORD
                                     paramCmd.password = CmdArgs(i + 1)
                                     i = i + 1
-                                Case "-sSAP"
+                                Case argSERVERSAP
                                     paramCmd.serverSAP = CmdArgs(i + 1)
                                     i = i + 1
-                                Case "-oSAP"
+                                Case argODBCSAP
                                     paramCmd.odbcSAP = CmdArgs(i + 1)
                                     i = i + 1
-                                Case "-dSAP"
+                                Case argDATABASESAP
                                     paramCmd.databaseSAP = CmdArgs(i + 1)
                                     i = i + 1
-                                Case "-uSAP"
+                                Case argUSERSAP
                                     paramCmd.userSAP = CmdArgs(i + 1)
                                     i = i + 1
-                                Case "-cSAP"
+                                Case argPASSWORDSAP
                                     paramCmd.passwordSAP = CmdArgs(i + 1)
                                     i = i + 1
-                                Case "-typeSAP"
+                                Case argTYPESAP
                                     If CmdArgs(i + 1) = "HANA" Then
                                         paramCmd.typeSAP = ParameterCmd.TypeDatabaseSAP.HANA
                                     Else
                                         paramCmd.typeSAP = ParameterCmd.TypeDatabaseSAP.SQLSERVER
                                     End If
                                     i = i + 1
-                                Case "-dr"
+                                Case argDriverSqlServer
                                     paramCmd.driverSqlServer = CmdArgs(i + 1)
                                     i = i + 1
-                                Case "-printer"
+                                Case argPRINTER
                                     paramCmd.printer = CmdArgs(i + 1)
                                     i = i + 1
                                     ' The installed printers are listed only when a log file is
@@ -97,66 +97,66 @@ Public Class Impresion
                                             End If
                                         Next
                                     End If
-                                Case "-paper"
+                                Case argPAPER
                                     paramCmd.paper = CmdArgs(i + 1)
                                     i = i + 1
-                                Case "-ncopies"
+                                Case argNUMCOPIES
                                     paramCmd.ncopies = CmdArgs(i + 1)
                                     i = i + 1
-                                Case "-l"
+                                Case argLANGUAGE
                                     paramCmd.language = CmdArgs(i + 1)
                                     i = i + 1
-                                Case "-lc"
+                                Case argLANGUAGECUSTOM
                                     paramCmd.languageCustom = CmdArgs(i + 1)
                                     i = i + 1
-                                Case "-w"
+                                Case argPREVIEW
                                     ' -w and -i exclude each other. The exception is caught below
                                     ' and ends parsing at this argument.
                                     If paramCmd.directPrint Then
                                         Throw New Exception("Multiples valores de impresion [-w|-i]")
                                     End If
                                     paramCmd.preview = True
-                                Case "-i"
+                                Case argDIRECTPRINT
                                     If paramCmd.preview Then
                                         Throw New Exception("Multiples valores de impresion [-w|-i]")
                                     End If
                                     paramCmd.directPrint = True
-                                Case "-sql"
+                                Case argSQL
                                     paramCmd.sql = CmdArgs(i + 1)
                                     i = i + 1
-                                Case "-p"
+                                Case argPARAMETER
                                     ' -p takes a name and a value, and -r takes a name and two
                                     ' values. All are joined with spaces and split on spaces
                                     ' later, so none of them may contain a space. The trailing
                                     ' space leaves an empty last element.
                                     paramCmd.parametros += CmdArgs(i + 1) & " " & CmdArgs(i + 2) & " "
                                     i = i + 2
-                                Case "-r"
+                                Case argRANG
                                     paramCmd.parametros += CmdArgs(i + 1) & " " & CmdArgs(i + 2) & " " & CmdArgs(i + 3) & " "
                                     i = i + 3
-                                Case "-pdf"
+                                Case argToPDF
                                     paramCmd.toPdf = True
                                     paramCmd.pathPdf = CmdArgs(i + 1)
                                     i = i + 1
-                                Case "-txt"
+                                Case argToTXT
                                     paramCmd.toTXT = True
                                     paramCmd.pathTxt = CmdArgs(i + 1)
                                     i = i + 1
-                                Case "-win"
+                                Case argWINAUT
                                     paramCmd.win = True
-                                Case "-dd"
+                                Case argDEFAULTDEMAND
                                     paramCmd.DefaultDemand = True
-                                Case "-hidden"
+                                Case argHIDDEN
                                     paramCmd.hidden = True
-                                Case "-preload"
+                                Case argPRELOAD
                                     paramCmd.preload = True
-                                Case "-container"
+                                Case argCONTENEDOR
                                     paramCmd.contenedor = True
                                     paramCmd.pathContenedor = CmdArgs(i + 1)
                                     i = i + 1
-                                Case "-sign"
+                                Case argFIRMA
                                     paramCmd.firma = True
-                                Case "-debug"
+                                Case argDEBUG
                                     paramCmd.ModeDebug = True
                             End Select
                         Next
