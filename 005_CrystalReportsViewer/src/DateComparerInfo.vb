@@ -7,8 +7,8 @@ Public Class DateComparerInfo
     Public Function Compare(ByVal info1 As Object, ByVal info2 As Object) As Integer Implements IComparer.Compare
 
         ' Both items must be FileInfo; anything else throws InvalidCastException.
-        Dim fileInfo1 As IO.FileInfo = CType(CType(info1, IO.FileSystemInfo), IO.FileInfo)
-        Dim fileInfo2 As IO.FileInfo = CType(CType(info2, IO.FileSystemInfo), IO.FileInfo)
+        Dim fileInfo1 As IO.FileInfo = CType(info1, IO.FileInfo)
+        Dim fileInfo2 As IO.FileInfo = CType(info2, IO.FileInfo)
         Dim dt1 As System.DateTime = fileInfo1.LastWriteTime
         Dim dt2 As System.DateTime = fileInfo2.LastWriteTime
 

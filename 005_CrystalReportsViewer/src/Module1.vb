@@ -106,8 +106,8 @@ Module Module1
                         ' The second argument is the folder handed to the watcher form; later
                         ' arguments are ignored.
                         Dim pathFILES As String = CmdArgs(1)
-                        Dim formWatgEX As New frmWatcher(pathFILES)
-                        formWatgEX.ShowDialog()
+                        Dim formWatcher As New frmWatcher(pathFILES)
+                        formWatcher.ShowDialog()
                     Else
                         MsgBox("CrystalReportsViewer.v12.exe " + argWATCHER & " " & "<ruta archivos>")
                     End If

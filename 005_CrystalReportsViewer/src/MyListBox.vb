@@ -27,8 +27,8 @@ Public Class MyListBox
 
         ' VB / on two Integers yields a Double, so the scale keeps its fraction. For a 32x32
         ' source and the 30x24 button: min(29/32, 23/32) = 0.71875, giving 23x23.
-        Dim scaleWidth As Double = CDbl(dstWidth / srcWidth)
-        Dim scaleHeight As Double = CDbl(dstHeight / srcHeight)
+        Dim scaleWidth As Double = dstWidth / srcWidth
+        Dim scaleHeight As Double = dstHeight / srcHeight
         Dim scale As Double = Math.Min(scaleWidth, scaleHeight)
 
         Dim nuevoWidth As Integer = CInt(srcWidth * scale)
@@ -145,10 +145,10 @@ Public Class MyListBox
 
     Private Sub Search(ByVal StrFilter As String)
         'Obtener la clausula WHERE del filtro
-        Dim var As String = Me.GetSqlFilter(Me.DataSource, StrFilter)
+        Dim filtro As String = Me.GetSqlFilter(Me.DataSource, StrFilter)
         'Filtrar 
         'esto es un DataView, que es la vista de la cache de la tabla, para lo cual no es necesario dispose
-        Dim vis As New DataView(Me.DataSource, var, Nothing, DataViewRowState.CurrentRows)
+        Dim vis As New DataView(Me.DataSource, filtro, Nothing, DataViewRowState.CurrentRows)
 
         ' Only an exact single match is taken silently; zero or several matches open the dialog.
         If vis.Count = 1 Then
@@ -198,7 +198,7 @@ Public Class MyListBox
     End Sub
 
     Private Sub TextBox1_PreviewKeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.PreviewKeyDownEventArgs) Handles TextBox1.PreviewKeyDown
-        ' KeyValue 9 is the Tab key; any other key clears the flag.
-        Me._TabPressed = e.KeyValue = 9
+        ' Any key but Tab clears the flag.
+        Me._TabPressed = e.KeyCode = Keys.Tab
     End Sub
 End Class

@@ -116,7 +116,7 @@ Public Class MyTextBox
         Dim v1, v2, v3 As String
 
 
-        If CInt(r1) >= 100 OrElse r2 <> "" OrElse r2 <> "" Then
+        If CInt(r1) >= 100 OrElse r2 <> "" OrElse r3 <> "" Then
             'Si año de 4 digitos, miramos donde se coloca
             'Pueden ser solo 2 de los 3 valores.
             If mask.IndexOf("d") < mask.IndexOf("M") AndAlso mask.IndexOf("M") < mask.IndexOf("y") Then
@@ -316,7 +316,7 @@ Public Class MyTextBox
 
     End Function
 
-    Private Sub SAPTextBox_Validating(ByVal sender As Object,
+    Private Sub MyTextBox_Validating(ByVal sender As Object,
                                      ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Validating
 
         Dim str As String = Me.Text

@@ -2,7 +2,7 @@ Imports System.Security.Cryptography
 
 Public Class ReportSigner
     Private _filename As String
-    Private _cipher As MD5
+    Private _md5 As MD5
     Private _hashString As String
     Private Const PROP_VALUE_TPV As String = "TPVHash"
 
@@ -10,19 +10,19 @@ Public Class ReportSigner
         If String.IsNullOrEmpty(filename) Then Throw New ArgumentException(idioma.Tradueix("3034", "No se ha informado un archivo"))
         If Not System.IO.File.Exists(filename) Then Throw New ArgumentException(idioma.Tradueix("2538", "No existe") & " " & filename)
         _filename = filename
-        _cipher = MD5.Create()
+        _md5 = MD5.Create()
     End Sub
 
     Public Function GetHashString() As String
         If Not String.IsNullOrEmpty(_hashString) Then Return _hashString
         If String.IsNullOrEmpty(_filename) Then Throw New ArgumentException(idioma.Tradueix("3034", "No se ha informado un archivo"))
-        Using _cipher
+        Using _md5
             Using stream As IO.FileStream = IO.File.OpenRead(_filename)
-                _hashString = GetStandardStringHash(_cipher.ComputeHash(stream)) '' primer hash ''
+                _hashString = GetStandardStringHash(_md5.ComputeHash(stream)) '' primer hash ''
 
                 _hashString = "BRASANO" & _hashString & "TPV" '' segundo hash salt''
 
-                _hashString = GetStandardStringHash(_cipher.ComputeHash(System.Text.Encoding.ASCII.GetBytes(_hashString))) '' segundo hash ''
+                _hashString = GetStandardStringHash(_md5.ComputeHash(System.Text.Encoding.ASCII.GetBytes(_hashString))) '' segundo hash ''
 
                 Return _hashString
             End Using
@@ -53,8 +53,8 @@ Public Class ReportSigner
 
     End Sub
 
-    Private Function GetStandardStringHash(ByVal stream() As Byte) As String
-        Return BitConverter.ToString(stream).Replace("-", String.Empty).ToLowerInvariant
+    Private Function GetStandardStringHash(ByVal hash() As Byte) As String
+        Return BitConverter.ToString(hash).Replace("-", String.Empty).ToLowerInvariant
     End Function
 
 End Class

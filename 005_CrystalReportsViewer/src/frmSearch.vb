@@ -10,7 +10,7 @@ Public Class frmSearch
 
     Private _DataView As DataView
 
-    Private Sub FormListbox_Load(sender As Object, e As EventArgs) Handles Me.Load
+    Private Sub frmSearch_Load(sender As Object, e As EventArgs) Handles Me.Load
         ' The rows are copied into a new table, so filtering never touches the caller's view.
         ' SelectedItem is a row of this copy, not of DataSource. DataSource must be set before the
         ' form loads.
@@ -23,7 +23,7 @@ Public Class frmSearch
 
     End Sub
 
-    Private Sub frmListbox_Shown(sender As Object, e As EventArgs) Handles Me.Shown
+    Private Sub frmSearch_Shown(sender As Object, e As EventArgs) Handles Me.Shown
         txtBuscar.Focus()
     End Sub
 
@@ -55,7 +55,7 @@ Public Class frmSearch
 
     End Sub
 
-    Private Sub frmListbox_KeyDown(sender As Object, e As KeyEventArgs) Handles Me.KeyDown
+    Private Sub frmSearch_KeyDown(sender As Object, e As KeyEventArgs) Handles Me.KeyDown
         If e.KeyCode = Keys.Enter Then
             bOk.PerformClick()
         End If
