@@ -6,7 +6,7 @@ Public Class Form1
     ' The example transport document is saved here, in the working directory, and sent from here.
     Private Const ArchivoDocumentoTransporte As String = "DocumentoTransporte.json"
 
-    Private Sub Button1_Click(sender As Object, e As EventArgs) Handles btnDocumentoTransporte.Click
+    Private Sub btnDocumentoTransporte_Click(sender As Object, e As EventArgs) Handles btnDocumentoTransporte.Click
         Try
             Dim json As String = If(IO.File.Exists(ArchivoDocumentoTransporte), IO.File.ReadAllText(ArchivoDocumentoTransporte), DocumentoTransporteEjemplo())
             Dim ws = WebServices.AT_DocumentosTransporte.CreateObject(True, My.Settings.TestUserName, My.Settings.TestPassword, "")
@@ -16,7 +16,7 @@ Public Class Form1
         End Try
     End Sub
 
-    Private Sub Button2_Click(sender As Object, e As EventArgs) Handles btnGenerarJsonDocumentoTransporte.Click
+    Private Sub btnGenerarJsonDocumentoTransporte_Click(sender As Object, e As EventArgs) Handles btnGenerarJsonDocumentoTransporte.Click
         Try
             Dim json As String = DocumentoTransporteEjemplo()
             IO.File.WriteAllText(ArchivoDocumentoTransporte, json)
@@ -26,7 +26,7 @@ Public Class Form1
         End Try
     End Sub
 
-    Private Sub Button3_Click(sender As Object, e As EventArgs) Handles btnComunicacionSeries.Click
+    Private Sub btnComunicacionSeries_Click(sender As Object, e As EventArgs) Handles btnComunicacionSeries.Click
         Try
             Dim serie As New WebServices.AT_ComunicacionSeries.MyRegistarSerieRequest With {
                 .serie = "S" & Now.ToString("yyyyMMddHHmmss"), .tipoSerie = "N", .classeDoc = "MG", .tipoDoc = "GT",

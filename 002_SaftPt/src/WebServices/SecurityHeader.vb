@@ -52,11 +52,11 @@ Public Class SecurityHeader
         Dim SymmetricKey(15) As Byte
         RandomSeed.GetBytes(SymmetricKey)
 
-        Dim tripleDes As SymmetricAlgorithm = SymmetricAlgorithm.Create()
-        tripleDes.Key = SymmetricKey
-        tripleDes.IV = SymmetricKey
-        tripleDes.Mode = CipherMode.ECB
-        Dim encryptor As ICryptoTransform = tripleDes.CreateEncryptor(tripleDes.Key, tripleDes.IV)
+        Dim aes As SymmetricAlgorithm = SymmetricAlgorithm.Create()
+        aes.Key = SymmetricKey
+        aes.IV = SymmetricKey
+        aes.Mode = CipherMode.ECB
+        Dim encryptor As ICryptoTransform = aes.CreateEncryptor(aes.Key, aes.IV)
 
         ' ENCRYPT Password 
         Dim NEnc As String = EncryptString(Me.Password, encryptor)
