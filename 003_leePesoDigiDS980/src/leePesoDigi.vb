@@ -47,15 +47,15 @@ Public Module leePesoDigi
             ' ReadExisting does not wait for data, so the pause gives the scale time to answer.
             Threading.Thread.Sleep(200)
             proto = Sp_Puerto.ReadExisting()
-            Dim tamanioProto As Integer
+            Dim codigoProto As Integer
             ' An empty or longer reply leaves the code at 0, which fails the acknowledgement test
             ' and yields -98.
             If (proto.Length = 1) Then
-                tamanioProto = AscW(Convert.ToChar(proto))
+                codigoProto = AscW(Convert.ToChar(proto))
             ElseIf (proto.Length = 2) Then
-                tamanioProto = AscW(Convert.ToChar(proto.Substring(0, 1)))
+                codigoProto = AscW(Convert.ToChar(proto.Substring(0, 1)))
             End If
-            If (tamanioProto = Presend) Then
+            If (codigoProto = Presend) Then
                 Try
                     Sp_Puerto.Write(escrituraPermanente00, 0, escrituraPermanente00.Length)
                     Threading.Thread.Sleep(500)
