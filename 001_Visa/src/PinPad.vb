@@ -222,14 +222,14 @@ Public Class PinPad
 		Dim strSQL As String
 		Dim nodeVentaOr As XmlNode
 		Dim nodeVentaDcc As XmlNode
-		Dim node777 As XmlNode
+		Dim nodeInfoAuxiliar As XmlNode
 
 		Try
 			nodeVentaOr = doc.SelectSingleNode("Operaciones/resultadoConsulta")
 			' Returns without writing when resultadoConsulta is absent.
 			If nodeVentaOr Is Nothing Then Return
 			nodeVentaDcc = doc.SelectSingleNode("Operaciones/resultadoConsulta/divisas")
-			node777 = doc.SelectSingleNode("Operaciones/resultadoConsulta/InfoAuxiliar")
+			nodeInfoAuxiliar = doc.SelectSingleNode("Operaciones/resultadoConsulta/InfoAuxiliar")
 
 			' This branch always leaves ROK as N. InfoAuxiliar may be absent, in which case the
 			' card fields are stored empty. porcentajeECB is compared case-insensitively,
@@ -255,11 +255,11 @@ Public Class PinPad
 				"       RNOMENTTERMACT=" & toSQL(Mid(getNodeText(nodeVentaDcc, "nombreEntTermAct"), 1, 20)) & ", " & _
 				"       RFECHAVALCAMBIO=" & toSQL(getNodeText(nodeVentaDcc, "fechaValidezCambio")) & ", " & _
 				"       RFIRMA=" & toSQL(Mid(getNodeText(nodeVentaOr, "firma"), 1, 100)) & ", " & _
-				"       RAUXPAISTARJETA=" & toSQL(Mid(getNodeText(node777, "aux.PaisTarjeta"), 1, 3)) & ", " & _
-				"       RMARCATARJ=" & toSQL(Mid(getNodeText(node777, "aux.MarcaTarjeta"), 1, 10)) & ", " & _
-				"       RTIPOTARJETA=" & toSQL(Mid(getNodeText(node777, "aux.TipoTarjeta"), 1, 3)) & ", " & _
-				"       RTARGCLI=" & toSQL(Mid(getNodeText(node777, "aux.NumeroTarjeta"), 1, 100)) & ", " & _
-				"       RMARCATARJNOMBRE=" & toSQL(Mid(getNodeText(node777, "aux.NombreMarcaTarjeta"), 1, 50)) & ", " & _
+				"       RAUXPAISTARJETA=" & toSQL(Mid(getNodeText(nodeInfoAuxiliar, "aux.PaisTarjeta"), 1, 3)) & ", " & _
+				"       RMARCATARJ=" & toSQL(Mid(getNodeText(nodeInfoAuxiliar, "aux.MarcaTarjeta"), 1, 10)) & ", " & _
+				"       RTIPOTARJETA=" & toSQL(Mid(getNodeText(nodeInfoAuxiliar, "aux.TipoTarjeta"), 1, 3)) & ", " & _
+				"       RTARGCLI=" & toSQL(Mid(getNodeText(nodeInfoAuxiliar, "aux.NumeroTarjeta"), 1, 100)) & ", " & _
+				"       RMARCATARJNOMBRE=" & toSQL(Mid(getNodeText(nodeInfoAuxiliar, "aux.NombreMarcaTarjeta"), 1, 50)) & ", " & _
 				"       ROK='N', " & _
 				"       UPDATEDATE = GetUtcDate(), " & _
 				"       UPDATECACODI=" & toSQL(rVisa("CACODI").ToString) & _
