@@ -242,7 +242,6 @@ Public Class frmParameters
                 .Size = CONTROL_SIZE
                 .DataType = MyTextBox.DataTypes.Fecha
                 .Text = Today
-                .Text = Today
 
             End With
             Me.Controls.Add(txt)
@@ -358,7 +357,6 @@ Public Class frmParameters
                     .Location = New System.Drawing.Point(CONTROL2_LEFT, _PosicionY)
                     .Size = CONTROL2_SIZE
                     .DataType = MyTextBox.DataTypes.Fecha
-                    .Text = Today
                     .Text = Today
                 End With
                 Me.Controls.Add(txt)
