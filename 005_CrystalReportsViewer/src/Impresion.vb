@@ -293,7 +293,7 @@ Public Class Impresion
                     log("New frmParameters.. fin")
                     Dim showForm As Boolean = True
                     ' Missing parameters open the dialog unless -dd is given. Cancelling returns 0
-                    ' without printing or exporting, after releasing the windows and the connection.
+                    ' without printing or exporting.
                     If fpr.NecessaryParameters > 0 Then
                         ' Se lanza pantalla para pedir parametros
                         log("Parametros.. se piden por pantalla")
@@ -301,8 +301,6 @@ Public Class Impresion
                             ' OK
                         Else
                             fpr.Dispose()
-                            f.Dispose()
-                            db.Dispose()
                             Return 0
                         End If
                     Else
@@ -400,11 +398,8 @@ Public Class Impresion
                                     rDoc.PrintToPrinter(paramCmd.ncopies, False, 0, 0)
                                 End If
                             Catch ex As Exception
-                                ' Print errors are shown, and the function returns -1 after
-                                ' releasing the viewer and the connection.
+                                ' Print errors are shown, and the function returns -1.
                                 MsgBox(ex.ToString)
-                                f.Dispose()
-                                db.Dispose()
                                 Return -1
                             End Try
                         End If
@@ -438,15 +433,18 @@ Public Class Impresion
 
         Catch ex As Exception
             ' ArgumentException shows only its message; other errors show the full trace. Either
-            ' way the viewer and the connection are released and the function returns -1.
+            ' way the function returns -1.
             If TypeOf ex Is ArgumentException Then
                 MsgBox(ex.Message, MsgBoxStyle.Critical)
             Else
                 MsgBox(ex.ToString, MsgBoxStyle.Critical)
             End If
+            Return -1
+        Finally
+            ' Releases the viewer and the connection on every early return and error; the normal
+            ' path has released them already and left both Nothing.
             If f IsNot Nothing Then f.Dispose()
             If db IsNot Nothing Then db.Dispose()
-            Return -1
         End Try
     End Function
 
